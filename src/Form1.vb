@@ -20,9 +20,9 @@ Public Class Form1
     Dim RootUrl As String
 
 
-    Private Sub Form1_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub Form1_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         On Error Resume Next
-        If System.IO.File.Exists(Application.StartupPath & "\" & OutFileName) Then Kill(Application.StartupPath & "\" & OutFileName)
+        If System.IO.File.Exists(Application.StartupPath & Path.DirectorySeparatorChar & OutFileName) Then Kill(Application.StartupPath & Path.DirectorySeparatorChar & OutFileName)
     End Sub
 
     Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -101,7 +101,7 @@ Public Class Form1
         Else
             KeyOk = True
         End If
-        If KeyOk = False Then Application.Exit()
+        If KeyOk = False Then End
     End Sub
 
 
@@ -115,7 +115,7 @@ Public Class Form1
             If File.Exists(SaveFileDialog1.FileName) = True Then
                 Kill(SaveFileDialog1.FileName)
             End If
-            My.Computer.FileSystem.MoveFile(FolderRoot & "\" & OutFileName, SaveFileDialog1.FileName)
+            My.Computer.FileSystem.MoveFile(FolderRoot & Path.DirectorySeparatorChar & OutFileName, SaveFileDialog1.FileName)
             Application.Exit()
         End If
     End Sub
@@ -384,12 +384,12 @@ StartupError:
         SizesListBox.Enabled = False
         Application.DoEvents()
 
-        Call ImageSquareCrop(SourceImageFileName, CInt(Val(Point1XLabel.Text)), CInt(Val(Point1YLabel.Text)), CInt(Val(Point2XLabel.Text)), CInt(Val(Point2YLabel.Text)), CInt(Val(Point3XLabel.Text)), CInt(Val(Point3YLabel.Text)), CInt(Val(Point4XLabel.Text)), CInt(Val(Point4YLabel.Text)), (Val(HeightTextBox.Text) / Val(WidthTextBox.Text)), FolderRoot & "\" & OutFileName)
+        Call ImageSquareCrop(SourceImageFileName, CInt(Val(Point1XLabel.Text)), CInt(Val(Point1YLabel.Text)), CInt(Val(Point2XLabel.Text)), CInt(Val(Point2YLabel.Text)), CInt(Val(Point3XLabel.Text)), CInt(Val(Point3YLabel.Text)), CInt(Val(Point4XLabel.Text)), CInt(Val(Point4YLabel.Text)), (Val(HeightTextBox.Text) / Val(WidthTextBox.Text)), FolderRoot & Path.DirectorySeparatorChar & OutFileName)
 
         ProgressBar1.Visible = False
         ProgressBar1.Value = 0
 
-        SourcePictureBox.Image = Image.FromFile(FolderRoot & "\" & OutFileName)
+        SourcePictureBox.Image = Image.FromFile(FolderRoot & Path.DirectorySeparatorChar & OutFileName)
 
         Button2.Enabled = True
         Button3.Enabled = True
@@ -544,12 +544,12 @@ StartupError:
             Label4.Text = " "
             Application.DoEvents()
 
-            Call ImageSquareCrop(SourceImageFileName, CInt(Val(Point1XLabel.Text)), CInt(Val(Point1YLabel.Text)), CInt(Val(Point2XLabel.Text)), CInt(Val(Point2YLabel.Text)), CInt(Val(Point3XLabel.Text)), CInt(Val(Point3YLabel.Text)), CInt(Val(Point4XLabel.Text)), CInt(Val(Point4YLabel.Text)), (Val(HeightTextBox.Text) / Val(WidthTextBox.Text)), FolderRoot & "\" & OutFileName)
+            Call ImageSquareCrop(SourceImageFileName, CInt(Val(Point1XLabel.Text)), CInt(Val(Point1YLabel.Text)), CInt(Val(Point2XLabel.Text)), CInt(Val(Point2YLabel.Text)), CInt(Val(Point3XLabel.Text)), CInt(Val(Point3YLabel.Text)), CInt(Val(Point4XLabel.Text)), CInt(Val(Point4YLabel.Text)), (Val(HeightTextBox.Text) / Val(WidthTextBox.Text)), FolderRoot & Path.DirectorySeparatorChar & OutFileName)
 
             ProgressBar1.Visible = False
             ProgressBar1.Value = 0
 
-            SourcePictureBox.Image = Image.FromFile(FolderRoot & "\" & OutFileName)
+            SourcePictureBox.Image = Image.FromFile(FolderRoot & Path.DirectorySeparatorChar & OutFileName)
 
             Button2.Enabled = True
             Button3.Enabled = True
@@ -678,12 +678,12 @@ StartupError:
         ProgressBar1.Value = 0
         ProgressBar1.Visible = False
         SourcePictureBox.Image.Dispose()
-        SourceImage.Save(FolderRoot & "\g" & OutFileName, Imaging.ImageFormat.Jpeg)
+        SourceImage.Save(FolderRoot & Path.DirectorySeparatorChar & "g" & OutFileName, Imaging.ImageFormat.Jpeg)
 
         SourceImage.Dispose()
-        Kill(FolderRoot & "\" & OutFileName)
-        My.Computer.FileSystem.RenameFile(FolderRoot & "\g" & OutFileName, OutFileName)
-        SourcePictureBox.Image = Image.FromFile(FolderRoot & "\" & OutFileName)
+        Kill(FolderRoot & Path.DirectorySeparatorChar & OutFileName)
+        My.Computer.FileSystem.RenameFile(FolderRoot & Path.DirectorySeparatorChar & "g" & OutFileName, OutFileName)
+        SourcePictureBox.Image = Image.FromFile(FolderRoot & Path.DirectorySeparatorChar & OutFileName)
 
         Call SaveOutFile()
     End Sub
@@ -760,22 +760,22 @@ StartupError:
         ProgressBar1.Value = 0
         ProgressBar1.Visible = False
         SourcePictureBox.Image.Dispose()
-        SourceImage.Save(FolderRoot & "\g" & OutFileName, Imaging.ImageFormat.Jpeg)
+        SourceImage.Save(FolderRoot & Path.DirectorySeparatorChar & "g" & OutFileName, Imaging.ImageFormat.Jpeg)
 
         SourceImage.Dispose()
-        Kill(FolderRoot & "\" & OutFileName)
-        My.Computer.FileSystem.RenameFile(FolderRoot & "\g" & OutFileName, OutFileName)
-        SourcePictureBox.Image = Image.FromFile(FolderRoot & "\" & OutFileName)
+        Kill(FolderRoot & Path.DirectorySeparatorChar & OutFileName)
+        My.Computer.FileSystem.RenameFile(FolderRoot & Path.DirectorySeparatorChar & "g" & OutFileName, OutFileName)
+        SourcePictureBox.Image = Image.FromFile(FolderRoot & Path.DirectorySeparatorChar & OutFileName)
 
         Call SaveOutFile()
     End Sub
 
     Private Sub Button2_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button2.Click
-        Call ImgToColor(FolderRoot & "\" & OutFileName)
+        Call ImgToColor(FolderRoot & Path.DirectorySeparatorChar & OutFileName)
     End Sub
 
     Private Sub Button3_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button3.Click
-        Call ImgToGray(FolderRoot & "\" & OutFileName)
+        Call ImgToGray(FolderRoot & Path.DirectorySeparatorChar & OutFileName)
     End Sub
 
     Private Sub Button4_Click(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -836,8 +836,8 @@ StartupError:
         Application.DoEvents()
         SourcePictureBox.Image.Dispose()
 
-        If File.Exists(Application.StartupPath & "\" & OutFileName) Then
-            Kill(Application.StartupPath & "\" & OutFileName)
+        If File.Exists(Application.StartupPath & Path.DirectorySeparatorChar & OutFileName) Then
+            Kill(Application.StartupPath & Path.DirectorySeparatorChar & OutFileName)
         End If
 
         ReadImage = Image.FromFile(SourceImageFileName)
