@@ -90,7 +90,8 @@ Public Class Form1Tests
     Shared Function Entry(ByVal Parent As Control) As Control
         For Each Child As Control In Parent.Controls
             If TypeOf Child Is TextBox OrElse TypeOf Child Is ComboBox AndAlso CType(Child, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then Return Child
-            If Entry(Child) IsNot Nothing Then Return Entry(Child)
+            Dim Found As Control = Entry(Child)
+            If Found IsNot Nothing Then Return Found
         Next
         Return Nothing
     End Function
