@@ -117,6 +117,10 @@ Public Class Form1
             End If
             My.Computer.FileSystem.MoveFile(FolderRoot & Path.DirectorySeparatorChar & OutFileName, SaveFileDialog1.FileName)
             Application.Exit()
+        Else
+            Button2.Enabled = True
+            Button3.Enabled = True
+            Button4.Enabled = True
         End If
     End Sub
 
@@ -139,6 +143,7 @@ Public Class Form1
         SourceImage = System.Drawing.Bitmap.FromFile(SourceImageFileName)
         MyGraphic = Graphics.FromImage(SampleImg) ' create destination
         MyGraphic.DrawImage(SourceImage, 0, 0, SampleImg.Width + 1, SampleImg.Height + 1) ' draw scaled
+        MyGraphic.Dispose()
         SourceImage.Dispose()
     End Sub
 
@@ -223,6 +228,7 @@ Public Class Form1
                     End If
                 Next ImgRows
             Next ImgCols
+            If PixCnt = 0 Then GoTo StartupError
             ThrRed = CInt(Math.Round(ThrRed / PixCnt * ThrRatio, 0))
             ThrGre = CInt(Math.Round(ThrGre / PixCnt * ThrRatio, 0))
             ThrBlu = CInt(Math.Round(ThrBlu / PixCnt * ThrRatio, 0))
@@ -429,8 +435,8 @@ StartupError:
         DpiLabel.Text = CStr(Math.Round(((Side3Length + Side4Length) / 2 / Val(WidthTextBox.Text)), 0)) & "dpi x " & CStr(Math.Round(((Side1Length + Side2Length) / 2 / Val(HeightTextBox.Text)), 0)) & "dpi"
 
         If FinalHeight < FinalWidth * AspRatio Then FinalHeight = CInt(Math.Round(FinalWidth * AspRatio, 0)) Else FinalWidth = CInt(Math.Round(FinalHeight / AspRatio, 0))
-        FinalHeight = Int(FinalHeight / CellSize) * CellSize
-        FinalWidth = Int(FinalWidth / CellSize) * CellSize
+        FinalHeight = Math.Max(1, Int(FinalHeight / CellSize)) * CellSize
+        FinalWidth = Math.Max(1, Int(FinalWidth / CellSize)) * CellSize
 
         DestImg = New Bitmap(FinalWidth, FinalHeight, Imaging.PixelFormat.Format24bppRgb)
         SourceImage = System.Drawing.Bitmap.FromFile(InFileName)
@@ -809,6 +815,7 @@ StartupError:
         Dim Intg1 As Integer
         CatName = SizesListBox.SelectedItem & "," & WidthTextBox.Text & "x" & HeightTextBox.Text & "|"
         FilCnt = GetSetting("Line", "Startup", "Sizes", "")
+        NewText = FilCnt
 
         For Intg1 = 1 To Len(FilCnt)
             If Mid(FilCnt, Intg1, Len(CatName)) = CatName Then NewText = Mid(FilCnt, 1, Intg1 - 1) & Mid(FilCnt, Intg1 + Len(CatName), Len(FilCnt) - Len(CatName) - Intg1 + 1)

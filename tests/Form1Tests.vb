@@ -31,11 +31,12 @@ Public Class Form1Tests
         Return Corners
     End Function
 
-    Sub DrawPhoto(ByVal WithSheet As Boolean)
+    ' The sheet on its dark background, or, given a Blank colour, nothing but that colour.
+    Sub DrawPhoto(ByVal Blank As Color)
         PhotoFile = Path.Combine(WorkFolder, "photo.png")
         Using Photo As New Bitmap(600, 800), Pen As Graphics = Graphics.FromImage(Photo)
-            Pen.Clear(If(WithSheet, Color.FromArgb(30, 30, 30), Color.FromArgb(235, 230, 215)))
-            If WithSheet Then
+            Pen.Clear(If(Blank.IsEmpty, Color.FromArgb(30, 30, 30), Blank))
+            If Blank.IsEmpty Then
                 Pen.Transform = SheetTurn()
                 Pen.FillRectangle(New SolidBrush(Color.FromArgb(235, 230, 215)), Sheet)
                 For Row = -1 To 1
@@ -52,9 +53,9 @@ Public Class Form1Tests
 
     ' Starts Form1 on a new photo as Form1_Load does once ConfirmActivation has passed, with the default sizes:
     ' the product-key check itself is not run, and nothing here passes it.
-    Sub Start(Optional ByVal WithSheet As Boolean = True)
+    Sub Start(Optional ByVal Blank As Color = Nothing)
         SaveSetting("Line", "Startup", "Sizes", "")
-        DrawPhoto(WithSheet)
+        DrawPhoto(Blank)
         Main = New Form1()
         GetType(Form).GetEvent("Load").RemoveEventHandler(Main, [Delegate].CreateDelegate(GetType(EventHandler), Main, GetType(Form1).GetMethod("Form1_Load", BindingFlags.NonPublic Or BindingFlags.Instance)))
         SetField("LineColr", Color.DarkBlue)
@@ -73,16 +74,21 @@ Public Class Form1Tests
         Return Main.Controls(Name)
     End Function
 
-    ' Answers the modal prompts to come, one reply each, as a user types it and presses Enter.
+    ' Answers the modal prompts to come, one reply each, as a user types it and presses Enter; Nothing cancels the prompt.
     Sub Answer(ByVal ParamArray Replies() As String)
         Dim Pending As New Queue(Of String)(Replies)
         Dim Clock As New Timer With {.Interval = 300}
         AddHandler Clock.Tick, Sub()
                                    Dim Prompt As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(Shown) Shown.Modal AndAlso Shown.Visible AndAlso Shown.AcceptButton IsNot Nothing)
                                    If Prompt Is Nothing Then Exit Sub
-                                   Entry(Prompt).Text = Pending.Dequeue()
+                                   Dim Reply As String = Pending.Dequeue()
                                    If Pending.Count = 0 Then Clock.Stop()
-                                   Prompt.AcceptButton.PerformClick()
+                                   If Reply Is Nothing Then
+                                       Prompt.CancelButton.PerformClick()
+                                   Else
+                                       Entry(Prompt).Text = Reply
+                                       Prompt.AcceptButton.PerformClick()
+                                   End If
                                End Sub
         Clock.Start()
     End Sub
@@ -193,6 +199,12 @@ Public Class Form1Tests
         Assert.Equal(12, Ctl("SizesListBox").Items.Count)
         Assert.Contains("|11x17 Landscape,17x11|", GetSetting("Line", "Startup", "Sizes"))
         Assert.DoesNotContain("11x17 Portrait", GetSetting("Line", "Startup", "Sizes"))
+        ' A width that no stored size has: nothing matches, and every size stays.
+        Dim Kept As String = GetSetting("Line", "Startup", "Sizes")
+        Ctl("WidthTextBox").Text = "9"
+        Ctl("Button7").PerformClick()
+        Assert.Equal(Kept, GetSetting("Line", "Startup", "Sizes"))
+        Assert.Equal(12, Ctl("SizesListBox").Items.Count)
     End Sub
 
     <Fact>
@@ -236,8 +248,11 @@ Public Class Form1Tests
         Dim Saved As String = Path.Combine(WorkFolder, "color.jpg")
         Start()
         Align()
-        Answer(Saved)
+        Answer(Nothing, Saved)
         Ctl("Button2").PerformClick()
+        ' The first save dialog was cancelled: the whitened sheet can still be saved.
+        Assert.True(Ctl("Button4").Enabled)
+        Ctl("Button4").PerformClick()
         Assert.False(File.Exists(OutFile))
         Dim Result() As Double = Shares(Saved)
         Assert.InRange(Result(0), 0.8, 1)
@@ -281,9 +296,12 @@ Public Class Form1Tests
 
     <Fact>
     Sub APhotoWithNoSheetLeavesAlignSheetOff()
-        Start(WithSheet:=False)
-        Assert.False(Ctl("Button5").Enabled)
-        Assert.True(Ctl("RotateButton").Enabled)
+        For Each Blank In {Color.FromArgb(235, 230, 215), Color.FromArgb(30, 30, 30)}
+            Start(Blank)
+            Assert.False(Ctl("Button5").Enabled)
+            Assert.True(Ctl("RotateButton").Enabled)
+            Main.Close()
+        Next
     End Sub
 
     <Fact>
