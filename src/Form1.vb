@@ -20,7 +20,7 @@ Public Class Form1
     Dim RootUrl As String
 
 
-    Private Sub Form1_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         On Error Resume Next
         If System.IO.File.Exists(Application.StartupPath & Path.DirectorySeparatorChar & OutFileName) Then Kill(Application.StartupPath & Path.DirectorySeparatorChar & OutFileName)
     End Sub
