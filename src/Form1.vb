@@ -148,15 +148,15 @@ Public Class Form1
     End Sub
 
     Sub LoadSizes()
-        Dim FilCnt As String
+        Dim SizesText As String
         SizesListBox.Items.Clear()
         SizesHeightListBox.Items.Clear()
         SizesWidthListBox.Items.Clear()
-        FilCnt = GetSetting("Line", "Startup", "Sizes", "")
-        If FilCnt = "" Then SaveSetting("Line", "Startup", "Sizes", "8.5x11 Portrait,8.5x11|8.5x11 Landscape,11x8.5|11x17 Portrait,11x17|11x17 Landscape,17x11|Legal Portrait,8.5x14|Legal Landscape,14x8.5|15x21 Landscape,21x15|17x22 Landscape,22x17|24x36 Landscape,36x24|30x42 Landscape,42x30|34x44 Landscape,44x34|Business Card,3.5x2|Check,6x2.75|")
-        FilCnt = GetSetting("Line", "Startup", "Sizes", "")
-        For FilPos1 = 1 To Len(FilCnt)
-            InByte = Asc(Mid(FilCnt, FilPos1, 1))
+        SizesText = GetSetting("Line", "Startup", "Sizes", "")
+        If SizesText = "" Then SaveSetting("Line", "Startup", "Sizes", "8.5x11 Portrait,8.5x11|8.5x11 Landscape,11x8.5|11x17 Portrait,11x17|11x17 Landscape,17x11|Legal Portrait,8.5x14|Legal Landscape,14x8.5|15x21 Landscape,21x15|17x22 Landscape,22x17|24x36 Landscape,36x24|30x42 Landscape,42x30|34x44 Landscape,44x34|Business Card,3.5x2|Check,6x2.75|")
+        SizesText = GetSetting("Line", "Startup", "Sizes", "")
+        For FilPos1 = 1 To Len(SizesText)
+            InByte = Asc(Mid(SizesText, FilPos1, 1))
             FilLin1 = FilLin1 & Chr(InByte)
             If InByte = 124 Then 'end of line marker found
                 FilLin1 = Mid(FilLin1, 1, Len(FilLin1) - 1)
@@ -417,7 +417,7 @@ StartupError:
         Dim ColrPoint1 As Color, SourceImage As Bitmap
         Dim Side1Length As Integer, Side2Length As Integer, SquareX1 As Integer, SquareY1 As Integer
         Dim Pt1XM As Integer, Pt1YM As Integer, Pt2XM As Integer, Pt2YM As Integer
-        Dim SideXLngth As Integer, SideYLngth As Integer
+        Dim DestX As Integer, DestY As Integer
         Dim DestImg As Bitmap
 
         Button5.Enabled = False
@@ -444,20 +444,20 @@ StartupError:
         ProgressBar1.Maximum = FinalHeight
         ProgressBar1.Value = 0
         ProgressBar1.Visible = True
-        For SideYLngth = 1 To FinalHeight
-            Pt1XM = CInt(Point1x + (Point4x - Point1x) * ((SideYLngth - 1) / (FinalHeight - 1)))
-            Pt1YM = CInt(Point1y + (Point4y - Point1y) * ((SideYLngth - 1) / (FinalHeight - 1)))
-            Pt2XM = CInt(Point2x + (Point3x - Point2x) * ((SideYLngth - 1) / (FinalHeight - 1)))
-            Pt2YM = CInt(Point2y + (Point3y - Point2y) * ((SideYLngth - 1) / (FinalHeight - 1)))
-            For SideXLngth = 1 To FinalWidth
-                SquareX1 = CInt(Pt1XM + (Pt2XM - Pt1XM) * ((SideXLngth - 1) / (FinalWidth - 1)))
-                SquareY1 = CInt(Pt1YM + (Pt2YM - Pt1YM) * ((SideXLngth - 1) / (FinalWidth - 1)))
+        For DestY = 1 To FinalHeight
+            Pt1XM = CInt(Point1x + (Point4x - Point1x) * ((DestY - 1) / (FinalHeight - 1)))
+            Pt1YM = CInt(Point1y + (Point4y - Point1y) * ((DestY - 1) / (FinalHeight - 1)))
+            Pt2XM = CInt(Point2x + (Point3x - Point2x) * ((DestY - 1) / (FinalHeight - 1)))
+            Pt2YM = CInt(Point2y + (Point3y - Point2y) * ((DestY - 1) / (FinalHeight - 1)))
+            For DestX = 1 To FinalWidth
+                SquareX1 = CInt(Pt1XM + (Pt2XM - Pt1XM) * ((DestX - 1) / (FinalWidth - 1)))
+                SquareY1 = CInt(Pt1YM + (Pt2YM - Pt1YM) * ((DestX - 1) / (FinalWidth - 1)))
                 ColrPoint1 = SourceImage.GetPixel(CInt(SquareX1 - 1), CInt(SquareY1 - 1))
-                DestImg.SetPixel(CInt(SideXLngth - 1), CInt(SideYLngth - 1), ColrPoint1)
-            Next SideXLngth
-            ProgressBar1.Value = SideYLngth
+                DestImg.SetPixel(CInt(DestX - 1), CInt(DestY - 1), ColrPoint1)
+            Next DestX
+            ProgressBar1.Value = DestY
             Application.DoEvents()
-        Next SideYLngth
+        Next DestY
         ProgressBar1.Value = 0
         ProgressBar1.Visible = False
         Application.DoEvents()
@@ -610,11 +610,11 @@ StartupError:
     Sub ImgToGray(ByVal InFileName)
         Dim ColrRed As Integer, ColrGre As Integer, ColrBlu As Integer, ColrGray As Integer
         Dim SquareX1 As Integer, SquareX2 As Integer, SquareY1 As Integer, SquareY2 As Integer
-        Dim SideXLngth As Integer, SideYLngth As Integer
+        Dim CellX As Integer, CellY As Integer
         Dim SourceImage As Bitmap
         Dim MyColr As Color
-        Dim CellTot As Integer, CellWdth As Integer, RedAvg As Integer
-        Dim BordrRat As Integer
+        Dim CellHeig As Integer, CellWdth As Integer, PixCnt As Integer
+        Dim SampleSteps As Integer
         Dim ColrRed2 As Integer, ColrGre2 As Integer, ColrBlu2 As Integer
         Dim ColorTolerance As Integer, BrightProbe As Double
 
@@ -628,39 +628,39 @@ StartupError:
         ProgressBar1.Visible = True
 
         BrightProbe = 1
-        CellTot = CellSize 'cell height
+        CellHeig = CellSize 'cell height
         CellWdth = CellSize    'cell width
-        If CellWdth <= CellTot Then BordrRat = CellWdth * 0.5 Else BordrRat = CellTot * 0.5
-        For SideXLngth = 1 To SourceImage.Width - 1 Step CellSize
+        If CellWdth <= CellHeig Then SampleSteps = CellWdth * 0.5 Else SampleSteps = CellHeig * 0.5
+        For CellX = 1 To SourceImage.Width - 1 Step CellSize
             Application.DoEvents()
             ProgressBar1.Value = ProgressBar1.Value + 1
-            For SideYLngth = 1 To SourceImage.Height - 1 Step CellSize
-                SquareX1 = SideXLngth
-                SquareX2 = SideXLngth + CellWdth
-                SquareY1 = SideYLngth
-                SquareY2 = SideYLngth + CellTot
-                RedAvg = 0
+            For CellY = 1 To SourceImage.Height - 1 Step CellSize
+                SquareX1 = CellX
+                SquareX2 = CellX + CellWdth
+                SquareY1 = CellY
+                SquareY2 = CellY + CellHeig
+                PixCnt = 0
                 ColrRed2 = 0
                 ColrGre2 = 0
                 ColrBlu2 = 0
                 ColorTolerance = 50
                 Do
-                    For Intg1 = SquareX1 To SquareX2 - 1 Step (SquareX2 - SquareX1) / BordrRat
-                        For Intg2 = SquareY1 To SquareY2 - 1 Step (SquareY2 - SquareY1) / BordrRat
+                    For Intg1 = SquareX1 To SquareX2 - 1 Step (SquareX2 - SquareX1) / SampleSteps
+                        For Intg2 = SquareY1 To SquareY2 - 1 Step (SquareY2 - SquareY1) / SampleSteps
                             MyColr = SourceImage.GetPixel(CInt(Intg1 - 1), CInt(Intg2 - 1))
                             If MyColr.R > ColorTolerance AndAlso MyColr.G > ColorTolerance AndAlso MyColr.B > ColorTolerance Then
                                 ColrRed2 = ColrRed2 + MyColr.R
                                 ColrGre2 = ColrGre2 + MyColr.G
                                 ColrBlu2 = ColrBlu2 + MyColr.B
-                                RedAvg = RedAvg + 1
+                                PixCnt = PixCnt + 1
                             End If
                         Next Intg2
                     Next Intg1
-                    If RedAvg < 15 Then ColorTolerance = ColorTolerance - 2
-                Loop Until RedAvg >= 15
-                ColrRed2 = CInt(ColrRed2 / RedAvg * 0.85)
-                ColrGre2 = CInt(ColrGre2 / RedAvg * 0.85)
-                ColrBlu2 = CInt(ColrBlu2 / RedAvg * 0.85)
+                    If PixCnt < 15 Then ColorTolerance = ColorTolerance - 2
+                Loop Until PixCnt >= 15
+                ColrRed2 = CInt(ColrRed2 / PixCnt * 0.85)
+                ColrGre2 = CInt(ColrGre2 / PixCnt * 0.85)
+                ColrBlu2 = CInt(ColrBlu2 / PixCnt * 0.85)
                 For Intg1 = SquareX1 To SquareX2 - 1
                     Application.DoEvents()
                     For Intg2 = SquareY1 To SquareY2 - 1
@@ -679,8 +679,8 @@ StartupError:
                         SourceImage.SetPixel(CInt(Intg1 - 1), CInt(Intg2 - 1), MyColr)
                     Next Intg2
                 Next Intg1
-            Next SideYLngth
-        Next SideXLngth
+            Next CellY
+        Next CellX
         ProgressBar1.Value = 0
         ProgressBar1.Visible = False
         SourcePictureBox.Image.Dispose()
@@ -697,11 +697,11 @@ StartupError:
     Sub ImgToColor(ByVal InFileName)
         Dim ColrRed As Integer, ColrGre As Integer, ColrBlu As Integer
         Dim SquareX1 As Integer, SquareX2 As Integer, SquareY1 As Integer, SquareY2 As Integer
-        Dim SideXLngth As Integer, SideYLngth As Integer
+        Dim CellX As Integer, CellY As Integer
         Dim SourceImage As Bitmap
         Dim MyColr As Color
-        Dim CellTot As Integer, CellWdth As Integer, RedAvg As Integer
-        Dim BordrRat As Integer
+        Dim CellHeig As Integer, CellWdth As Integer, PixCnt As Integer
+        Dim SampleSteps As Integer
         Dim ColrRed2 As Integer, ColrGre2 As Integer, ColrBlu2 As Integer
         Dim ColorTolerance As Integer
 
@@ -714,39 +714,39 @@ StartupError:
         ProgressBar1.Value = 0
         ProgressBar1.Visible = True
 
-        CellTot = CellSize 'cell height
+        CellHeig = CellSize 'cell height
         CellWdth = CellSize    'cell width
-        If CellWdth <= CellTot Then BordrRat = CellWdth * 0.6 Else BordrRat = CellTot * 0.6
-        For SideXLngth = 1 To SourceImage.Width - 1 Step CellSize
+        If CellWdth <= CellHeig Then SampleSteps = CellWdth * 0.6 Else SampleSteps = CellHeig * 0.6
+        For CellX = 1 To SourceImage.Width - 1 Step CellSize
             Application.DoEvents()
             ProgressBar1.Value = ProgressBar1.Value + 1
-            For SideYLngth = 1 To SourceImage.Height - 1 Step CellSize
-                SquareX1 = SideXLngth
-                SquareX2 = SideXLngth + CellWdth
-                SquareY1 = SideYLngth
-                SquareY2 = SideYLngth + CellTot
-                RedAvg = 0
+            For CellY = 1 To SourceImage.Height - 1 Step CellSize
+                SquareX1 = CellX
+                SquareX2 = CellX + CellWdth
+                SquareY1 = CellY
+                SquareY2 = CellY + CellHeig
+                PixCnt = 0
                 ColrRed2 = 0
                 ColrGre2 = 0
                 ColrBlu2 = 0
                 ColorTolerance = 30
                 Do
-                    For Intg1 = SquareX1 To SquareX2 - 1 Step (SquareX2 - SquareX1) / BordrRat
-                        For Intg2 = SquareY1 To SquareY2 - 1 Step (SquareY2 - SquareY1) / BordrRat
+                    For Intg1 = SquareX1 To SquareX2 - 1 Step (SquareX2 - SquareX1) / SampleSteps
+                        For Intg2 = SquareY1 To SquareY2 - 1 Step (SquareY2 - SquareY1) / SampleSteps
                             MyColr = SourceImage.GetPixel(CInt(Intg1 - 1), CInt(Intg2 - 1))
                             If MyColr.R > ColorTolerance AndAlso MyColr.G > ColorTolerance AndAlso MyColr.B > ColorTolerance Then
                                 ColrRed2 = ColrRed2 + MyColr.R
                                 ColrGre2 = ColrGre2 + MyColr.G
                                 ColrBlu2 = ColrBlu2 + MyColr.B
-                                RedAvg = RedAvg + 1
+                                PixCnt = PixCnt + 1
                             End If
                         Next Intg2
                     Next Intg1
-                    If RedAvg < 15 Then ColorTolerance = ColorTolerance - 2
-                Loop Until RedAvg >= 15
-                ColrRed2 = CInt(ColrRed2 / RedAvg * 0.9)
-                ColrGre2 = CInt(ColrGre2 / RedAvg * 0.9)
-                ColrBlu2 = CInt(ColrBlu2 / RedAvg * 0.9)
+                    If PixCnt < 15 Then ColorTolerance = ColorTolerance - 2
+                Loop Until PixCnt >= 15
+                ColrRed2 = CInt(ColrRed2 / PixCnt * 0.9)
+                ColrGre2 = CInt(ColrGre2 / PixCnt * 0.9)
+                ColrBlu2 = CInt(ColrBlu2 / PixCnt * 0.9)
                 For Intg1 = SquareX1 To SquareX2 - 1
                     Application.DoEvents()
                     For Intg2 = SquareY1 To SquareY2 - 1
@@ -761,8 +761,8 @@ StartupError:
                         SourceImage.SetPixel(CInt(Intg1 - 1), CInt(Intg2 - 1), MyColr)
                     Next Intg2
                 Next Intg1
-            Next SideYLngth
-        Next SideXLngth
+            Next CellY
+        Next CellX
         ProgressBar1.Value = 0
         ProgressBar1.Visible = False
         SourcePictureBox.Image.Dispose()
@@ -798,27 +798,27 @@ StartupError:
     End Sub
 
     Private Sub Button6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button6.Click
-        Dim CatName As String
-        CatName = InputBox("Please enter a description for this size.", "ShootAndScan")
-        CatName = CatName & ","
-        CatName = CatName & InputBox("Please enter a width for this size.", "ShootAndScan")
-        CatName = CatName & "x"
-        CatName = CatName & InputBox("Please enter a height for this size.", "ShootAndScan")
-        CatName = CatName & "|"
-        SaveSetting("Line", "Startup", "Sizes", GetSetting("Line", "Startup", "Sizes") & CatName)
+        Dim SizeEntry As String
+        SizeEntry = InputBox("Please enter a description for this size.", "ShootAndScan")
+        SizeEntry = SizeEntry & ","
+        SizeEntry = SizeEntry & InputBox("Please enter a width for this size.", "ShootAndScan")
+        SizeEntry = SizeEntry & "x"
+        SizeEntry = SizeEntry & InputBox("Please enter a height for this size.", "ShootAndScan")
+        SizeEntry = SizeEntry & "|"
+        SaveSetting("Line", "Startup", "Sizes", GetSetting("Line", "Startup", "Sizes") & SizeEntry)
         Call LoadSizes()
     End Sub
 
     Private Sub Button7_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button7.Click
-        Dim CatName As String, FilCnt As String
+        Dim SizeEntry As String, SizesText As String
         Dim NewText As String
         Dim Intg1 As Integer
-        CatName = SizesListBox.SelectedItem & "," & WidthTextBox.Text & "x" & HeightTextBox.Text & "|"
-        FilCnt = GetSetting("Line", "Startup", "Sizes", "")
-        NewText = FilCnt
+        SizeEntry = SizesListBox.SelectedItem & "," & WidthTextBox.Text & "x" & HeightTextBox.Text & "|"
+        SizesText = GetSetting("Line", "Startup", "Sizes", "")
+        NewText = SizesText
 
-        For Intg1 = 1 To Len(FilCnt)
-            If Mid(FilCnt, Intg1, Len(CatName)) = CatName Then NewText = Mid(FilCnt, 1, Intg1 - 1) & Mid(FilCnt, Intg1 + Len(CatName), Len(FilCnt) - Len(CatName) - Intg1 + 1)
+        For Intg1 = 1 To Len(SizesText)
+            If Mid(SizesText, Intg1, Len(SizeEntry)) = SizeEntry Then NewText = Mid(SizesText, 1, Intg1 - 1) & Mid(SizesText, Intg1 + Len(SizeEntry), Len(SizesText) - Len(SizeEntry) - Intg1 + 1)
         Next Intg1
         SaveSetting("Line", "Startup", "Sizes", NewText)
         Call LoadSizes()
