@@ -452,8 +452,8 @@ StartupError:
             For DestX = 1 To FinalWidth
                 SquareX1 = CInt(Pt1XM + (Pt2XM - Pt1XM) * ((DestX - 1) / (FinalWidth - 1)))
                 SquareY1 = CInt(Pt1YM + (Pt2YM - Pt1YM) * ((DestX - 1) / (FinalWidth - 1)))
-                ColrPoint1 = SourceImage.GetPixel(CInt(SquareX1 - 1), CInt(SquareY1 - 1))
-                DestImg.SetPixel(CInt(DestX - 1), CInt(DestY - 1), ColrPoint1)
+                ColrPoint1 = SourceImage.GetPixel(SquareX1 - 1, SquareY1 - 1)
+                DestImg.SetPixel(DestX - 1, DestY - 1, ColrPoint1)
             Next DestX
             ProgressBar1.Value = DestY
             Application.DoEvents()
@@ -567,8 +567,8 @@ StartupError:
     Sub MarkPoint(ByVal X As Integer, ByVal Y As Integer, ByVal Colr As Color)
         On Error Resume Next
         For Intg1 = -6 To 6
-            SampleImg.SetPixel(CInt(X + Intg1 - 1), CInt(Y - 1), Colr)
-            SampleImg.SetPixel(CInt(X - 1), CInt(Y + Intg1 - 1), Colr)
+            SampleImg.SetPixel(X + Intg1 - 1, Y - 1, Colr)
+            SampleImg.SetPixel(X - 1, Y + Intg1 - 1, Colr)
         Next Intg1
         SourcePictureBox.Image = SampleImg
     End Sub
@@ -583,7 +583,7 @@ StartupError:
             If Int(Int(Intg1 / 5) / 2) * 2 = Int(Intg1 / 5) Then
                 CntX = CInt(Math.Round(Intg1 / Lngth1 * (X2 - X1), 0) + X1)
                 CntY = CInt(Math.Round(Intg1 / Lngth1 * (Y2 - Y1), 0) + Y1)
-                SampleImg.SetPixel(CInt(CntX - 1), CInt(CntY - 1), Colr)
+                SampleImg.SetPixel(CntX - 1, CntY - 1, Colr)
             End If
         Next Intg1
 
@@ -647,7 +647,7 @@ StartupError:
                 Do
                     For Intg1 = SquareX1 To SquareX2 - 1 Step (SquareX2 - SquareX1) / SampleSteps
                         For Intg2 = SquareY1 To SquareY2 - 1 Step (SquareY2 - SquareY1) / SampleSteps
-                            MyColr = SourceImage.GetPixel(CInt(Intg1 - 1), CInt(Intg2 - 1))
+                            MyColr = SourceImage.GetPixel(Intg1 - 1, Intg2 - 1)
                             If MyColr.R > ColorTolerance AndAlso MyColr.G > ColorTolerance AndAlso MyColr.B > ColorTolerance Then
                                 ColrRed2 = ColrRed2 + MyColr.R
                                 ColrGre2 = ColrGre2 + MyColr.G
@@ -665,7 +665,7 @@ StartupError:
                     Application.DoEvents()
                     For Intg2 = SquareY1 To SquareY2 - 1
                         'test all the pixels within the square and set everything that is too similar
-                        MyColr = SourceImage.GetPixel(CInt(Intg1 - 1), CInt(Intg2 - 1))
+                        MyColr = SourceImage.GetPixel(Intg1 - 1, Intg2 - 1)
                         ColrRed = MyColr.R
                         ColrGre = MyColr.G
                         ColrBlu = MyColr.B
@@ -676,7 +676,7 @@ StartupError:
                         If ColrBlu > ColrBlu2 Then ColrBlu = 255
                         ColrGray = CInt(((ColrRed + ColrGre + ColrBlu) / 3) * BrightProbe)
                         MyColr = Color.FromArgb(ColrGray, ColrGray, ColrGray)
-                        SourceImage.SetPixel(CInt(Intg1 - 1), CInt(Intg2 - 1), MyColr)
+                        SourceImage.SetPixel(Intg1 - 1, Intg2 - 1, MyColr)
                     Next Intg2
                 Next Intg1
             Next CellY
@@ -733,7 +733,7 @@ StartupError:
                 Do
                     For Intg1 = SquareX1 To SquareX2 - 1 Step (SquareX2 - SquareX1) / SampleSteps
                         For Intg2 = SquareY1 To SquareY2 - 1 Step (SquareY2 - SquareY1) / SampleSteps
-                            MyColr = SourceImage.GetPixel(CInt(Intg1 - 1), CInt(Intg2 - 1))
+                            MyColr = SourceImage.GetPixel(Intg1 - 1, Intg2 - 1)
                             If MyColr.R > ColorTolerance AndAlso MyColr.G > ColorTolerance AndAlso MyColr.B > ColorTolerance Then
                                 ColrRed2 = ColrRed2 + MyColr.R
                                 ColrGre2 = ColrGre2 + MyColr.G
@@ -750,7 +750,7 @@ StartupError:
                 For Intg1 = SquareX1 To SquareX2 - 1
                     Application.DoEvents()
                     For Intg2 = SquareY1 To SquareY2 - 1
-                        MyColr = SourceImage.GetPixel(CInt(Intg1 - 1), CInt(Intg2 - 1))
+                        MyColr = SourceImage.GetPixel(Intg1 - 1, Intg2 - 1)
                         ColrRed = MyColr.R
                         ColrGre = MyColr.G
                         ColrBlu = MyColr.B
@@ -758,7 +758,7 @@ StartupError:
                         If ColrGre > ColrGre2 Then ColrGre = 255
                         If ColrBlu > ColrBlu2 Then ColrBlu = 255
                         MyColr = Color.FromArgb(ColrRed, ColrGre, ColrBlu)
-                        SourceImage.SetPixel(CInt(Intg1 - 1), CInt(Intg2 - 1), MyColr)
+                        SourceImage.SetPixel(Intg1 - 1, Intg2 - 1, MyColr)
                     Next Intg2
                 Next Intg1
             Next CellY
